@@ -1,3 +1,6 @@
+Option Strict Off
+Option Explicit On
+
 Imports System.ComponentModel
 Imports System.Web.Services
 Imports System.Web.Services.Protocols
@@ -150,5 +153,7 @@ Namespace WSBatchListings
         End Property
     End Class
     
+    '''<remarks/>
+    <System.CodeDom.Compiler.GeneratedCodeAttribute("System.Web.Services", "2.0.50727.1433")>  _
     Public Delegate Sub UploadCompletedEventHandler(ByVal sender As Object, ByVal e As UploadCompletedEventArgs)
 End Namespace

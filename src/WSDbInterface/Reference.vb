@@ -1,3 +1,6 @@
+Option Strict Off
+Option Explicit On
+
 Imports System.ComponentModel
 Imports System.Web.Services
 Imports System.Web.Services.Protocols
@@ -227,6 +230,8 @@ Namespace WSDbInterface
         End Property
     End Class
     
+    '''<remarks/>
+    <System.CodeDom.Compiler.GeneratedCodeAttribute("System.Web.Services", "2.0.50727.1433")>  _
     Public Delegate Sub ExecuteCompletedEventHandler(ByVal sender As Object, ByVal e As ExecuteCompletedEventArgs)
     
     <System.CodeDom.Compiler.GeneratedCodeAttribute("System.Web.Services", "2.0.50727.1433"),  _
@@ -260,5 +265,7 @@ Namespace WSDbInterface
         End Property
     End Class
     
+    '''<remarks/>
+    <System.CodeDom.Compiler.GeneratedCodeAttribute("System.Web.Services", "2.0.50727.1433")>  _
     Public Delegate Sub UpdateBatchCompletedEventHandler(ByVal sender As Object, ByVal e As UpdateBatchCompletedEventArgs)
 End Namespace

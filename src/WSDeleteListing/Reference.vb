@@ -1,3 +1,6 @@
+Option Strict Off
+Option Explicit On
+
 Imports System.ComponentModel
 Imports System.Web.Services
 Imports System.Web.Services.Protocols
@@ -169,5 +172,7 @@ Namespace WSDeleteListing
         End Property
     End Class
     
+    '''<remarks/>
+    <System.CodeDom.Compiler.GeneratedCodeAttribute("System.Web.Services", "2.0.50727.1433")>  _
     Public Delegate Sub ExecuteCompletedEventHandler(ByVal sender As Object, ByVal e As ExecuteCompletedEventArgs)
 End Namespace

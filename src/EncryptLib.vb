@@ -39,21 +39,18 @@ Module EncryptLib
     Public Function DecryptString(ByRef stringToDecrypt As String, Optional ByVal sEncryptionKey As String = EncryptionKey) As String
 
 
-        Dim inputByteArray(stringToDecrypt.Length) As Byte
+        Dim inputByteArray() As Byte
 
         Key = System.Text.Encoding.UTF8.GetBytes(Left(sEncryptionKey, 8))
 
         Dim des As New System.Security.Cryptography.DESCryptoServiceProvider()
-        Dim sEncryptedString As String
         inputByteArray = Convert.FromBase64String(stringToDecrypt)
         Dim ms As New System.IO.MemoryStream()
         Dim cs As New System.Security.Cryptography.CryptoStream(ms, _
         des.CreateDecryptor(Key, IV), System.Security.Cryptography.CryptoStreamMode.Write)
         cs.Write(inputByteArray, 0, inputByteArray.Length)
         cs.FlushFinalBlock()
-        Dim encoding As System.Text.Encoding = System.Text.Encoding.UTF8
-        sEncryptedString = encoding.GetString(ms.ToArray())
-        Return sEncryptedString
+        Return System.Text.Encoding.UTF8.GetString(ms.ToArray())
     End Function 'DecryptString
 
 

@@ -72,7 +72,7 @@ Namespace TorvaVelServerNameSpace
                 CommandType, _
                 LockType, _
                 ErrorText, _
-                EncryptLib.EncryptString((SQLCommand.GetHashCode.ToString())))
+                EncryptLib.EncryptString(SQLCommand.GetHashCode.ToString()))
                 s.Open()
                 s.WriteText(sResults)
                 s.Position = 0

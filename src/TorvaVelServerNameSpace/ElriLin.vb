@@ -125,18 +125,18 @@ Namespace TorvaVelServerNameSpace
             End Function
 
             Private Function StringToArray(ByRef ResultsStr As String) As Object
-                Dim tmpstr As Object, tmparray As Object
+                Dim ResultLines As Object, Fields As Object
                 Dim i, j As Long
                 Dim results(,) As String
 
-                tmpstr = Split(ResultsStr, vbTab)
-                tmparray = Split(tmpstr(0), "|")
+                ResultLines = Split(ResultsStr, vbTab)
+                Fields = Split(ResultLines(0), "|")
 
-                ReDim results(3, UBound(tmparray))
+                ReDim results(3, UBound(Fields))
                 For i = 0 To 3
-                    tmparray = Split(tmpstr(i), "|")
-                    For j = 0 To UBound(tmparray)
-                        results(i, j) = tmparray(j)
+                    Fields = Split(ResultLines(i), "|")
+                    For j = 0 To UBound(Fields)
+                        results(i, j) = Fields(j)
                     Next
                 Next
 
